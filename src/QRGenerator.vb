@@ -1,0 +1,4 @@
+Imports QRCoder
+Public Class QRGenerator
+
+End Class
