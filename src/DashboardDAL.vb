@@ -16,8 +16,6 @@ Public Class DashboardDAL
             "SELECT COUNT(*) FROM students",
             con)
 
-            con.Open()
-
             count = Convert.ToInt32(cmd.ExecuteScalar())
 
         End Using
@@ -40,8 +38,6 @@ Public Class DashboardDAL
             "SELECT COUNT(*) FROM results",
             con)
 
-            con.Open()
-
             count = Convert.ToInt32(cmd.ExecuteScalar())
 
         End Using
@@ -63,8 +59,6 @@ Public Class DashboardDAL
             Dim cmd As New MySqlCommand(
             "SELECT COUNT(*) FROM transcripts",
             con)
-
-            con.Open()
 
             count = Convert.ToInt32(cmd.ExecuteScalar())
 

@@ -20,6 +20,7 @@ Partial Public Class Login
             Session("USER_ID") = userRow("user_id")
             Session("FULL_NAME") = userRow("full_name")
             Session("ROLE") = userRow("role_name")
+            Session("IS_SUPERADMIN") = (userRow("role_name").ToString() = "SuperAdmin")
             Response.Redirect("~/Dashboard.aspx")
         Else
             ' SweetAlert for invalid login

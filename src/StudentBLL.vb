@@ -1,0 +1,7 @@
+Public Class StudentBLL
+
+    Public Shared Function SearchStudents(prefix As String) As List(Of String)
+        Return StudentDAL.SearchStudents(prefix)
+    End Function
+
+End Class
