@@ -4,7 +4,7 @@
 #   ./site.sh start [--fresh]  builds, loads the schema when the database is new (or with --fresh), serves the
 #                              site on 127.0.0.1 and prints its address
 #   ./site.sh stop             stops the site
-#   ./site.sh test             starts the site on a fresh database and runs the tests
+#   ./site.sh test             builds and starts the site on a fresh database, runs the tests, stops it
 set -euo pipefail
 cd "$(dirname "$0")"
 ROOT=$PWD
@@ -79,6 +79,7 @@ case "${1:-}" in
     stop) stop ;;
     test)
         start --fresh
+        trap stop EXIT
         NSS_URL="http://127.0.0.1:$PORT/" dotnet test tests/NursingSchoolSystem.Tests -nologo
         ;;
     *) sed -n '2,7p' "$0"; exit 2 ;;
