@@ -50,6 +50,15 @@ Public Class SiteClient
         Return Html
     End Function
 
+    ''' <summary>Clicks the link with the given text (Edit, Update, Delete, ...) in the first grid row that shows rowText and has one.</summary>
+    Public Function Command(rowText As String, name As String, Optional fields As Object = Nothing) As String
+        For Each row As Match In Regex.Matches(Html, "<tr.*?</tr>", RegexOptions.Singleline)
+            Dim link = Regex.Match(WebUtility.HtmlDecode(row.Value), "__doPostBack\('([^']*)','([^']*)'\)""[^>]*>" & name & "<")
+            If row.Value.Contains(rowText) AndAlso link.Success Then Return PostBack(link.Groups(1).Value, link.Groups(2).Value, fields)
+        Next
+        Throw New Xunit.Sdk.XunitException($"No {name} in a row of {rowText}")
+    End Function
+
     ''' <summary>The form's name for a control ID (a content page's names end in $ID).</summary>
     Public Function NameOf_(id As String) As String
         Dim m = Regex.Match(Html, "name=""([^""]*\$)?" & Regex.Escape(id) & """")
@@ -128,6 +137,13 @@ Public Module Db
 
     Public Function Hash(password As String) As String
         Return Convert.ToBase64String(System.Security.Cryptography.SHA256.HashData(System.Text.Encoding.UTF8.GetBytes(password)))
+    End Function
+
+    ''' <summary>Adds a role of its own and a user in it, and returns the username.</summary>
+    Public Function AddUserInNewRole(password As String) As String
+        Dim role = "Role" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Scalar("INSERT INTO roles(role_name) VALUES(@p0)", role)
+        Return AddUser(role, password)
     End Function
 
     ''' <summary>Adds a user with the given role name and returns a unique username.</summary>
