@@ -32,7 +32,7 @@ Public Class UsersManagement
 
     ' ---------------- Load Users with Roles ----------------
     Private Sub LoadUsers()
-        Dim loggedInRole As String = Session("role_name")
+        Dim loggedInRole As String = Session("ROLE")
         Using con As MySqlConnection = DatabaseHelper.GetConnection()
             Dim sql As String = "SELECT u.user_id, u.full_name, u.username, u.is_active, u.role_id, r.role_name FROM users u INNER JOIN roles r ON u.role_id = r.role_id"
             ' Hide SuperAdmin from other roles
@@ -99,7 +99,7 @@ Public Class UsersManagement
         End Using
 
         ' Set current role
-        ddl.SelectedValue = CType(gvUsers.Rows(e.NewEditIndex).FindControl("ddlRoleEdit"), DropDownList).SelectedValue
+        ddl.SelectedValue = gvUsers.DataKeys(e.NewEditIndex).Values("role_id").ToString()
 
     End Sub
 
