@@ -22,11 +22,17 @@ Public Class SiteClient
     End Function
 
     ''' <summary>Clicks the submit button whose ID is given, after setting fields by control ID.</summary>
-    Public Function Click(buttonId As String, Optional fields As Object = Nothing) As String
+    Public Function Click(buttonId As String, Optional fields As Object = Nothing, Optional fileName As String = Nothing, Optional file As Byte() = Nothing) As String
         Dim form = FormFields(fields)
         Dim name = NameOf_(buttonId)
         form(name) = Regex.Match(Html, "name=""" & Regex.Escape(name) & """[^>]*value=""([^""]*)""").Groups(1).Value
-        Return Post(form)
+        If fileName Is Nothing Then Return Post(form)
+        Dim content As New MultipartFormDataContent()
+        For Each field In form
+            content.Add(New StringContent(field.Value), field.Key)
+        Next
+        content.Add(New ByteArrayContent(file), NameOf_("fuExcel"), fileName)
+        Return Post(form, content)
     End Function
 
     ''' <summary>Raises a postback event, as __doPostBack does for a link or a grid command.</summary>
@@ -37,12 +43,12 @@ Public Class SiteClient
         Return Post(form)
     End Function
 
-    Public Function Post(form As Dictionary(Of String, String), Optional content As HttpContent = Nothing) As String
+    Private Function Post(form As Dictionary(Of String, String), Optional content As HttpContent = Nothing) As String
         Dim action = WebUtility.HtmlDecode(Regex.Match(Html, "<form[^>]*action=""([^""]*)""").Groups(1).Value)
         Return Send(New HttpRequestMessage(HttpMethod.Post, New Uri(Url, action)) With {.Content = If(content, New FormUrlEncodedContent(form))})
     End Function
 
-    Private Function Send(request As HttpRequestMessage) As String
+    Public Function Send(request As HttpRequestMessage) As String
         Dim response = http.SendAsync(request).Result
         Html = response.Content.ReadAsStringAsync().Result
         Url = response.RequestMessage.RequestUri
