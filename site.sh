@@ -15,7 +15,7 @@ DB=nursing_school
 export MONO_IOMAP=all
 
 install() {
-    local pkgs="mono-complete mono-fastcgi-server4 nginx-light mariadb-server libmono-microsoft-web-infrastructure1.0-cil"
+    local pkgs="curl mono-complete mono-fastcgi-server4 nginx-light mariadb-server libmono-microsoft-web-infrastructure1.0-cil"
     dpkg -s $pkgs >/dev/null 2>&1 && return
     apt-get update
     DEBIAN_FRONTEND=noninteractive apt-get install -y $pkgs

@@ -119,6 +119,13 @@ Public Class SiteClient
         client.SignIn("superadmin", "Admin@123")
         Return client
     End Function
+
+    ''' <summary>Signs in as a new user of the given role.</summary>
+    Public Shared Function AsNewUser(role As String) As SiteClient
+        Dim client As New SiteClient()
+        client.SignIn(Db.AddUser(role, "Secret1"), "Secret1")
+        Return client
+    End Function
 End Class
 
 ''' <summary>The site's database, read and written directly to arrange and check what the pages do.</summary>

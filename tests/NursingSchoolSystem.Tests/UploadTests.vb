@@ -2,9 +2,9 @@ Imports Xunit
 
 Public Class UploadTests
 
-    Private Shared Function Preview(site As SiteClient, fileName As String, file As Byte(), Optional level As Integer = 1, Optional semester As Integer = 1) As String
+    Private Shared Function Preview(site As SiteClient, fileName As String, file As Byte()) As String
         site.Get("UploadSemesterResults.aspx")
-        Return site.Click("btnPreview", New With {.ddlSession = "1", .ddlLevel = level.ToString(), .ddlSemester = semester.ToString()}, fileName, file)
+        Return site.Click("btnPreview", New With {.ddlSession = "1", .ddlLevel = "1", .ddlSemester = "1"}, fileName, file)
     End Function
 
     Private Shared Function Upload(site As SiteClient, fileName As String, file As Byte()) As String
@@ -12,28 +12,22 @@ Public Class UploadTests
         Return site.Click("btnUpload")
     End Function
 
-    Private Shared Function SignedInAs(role As String) As SiteClient
-        Dim site As New SiteClient()
-        site.SignIn(Db.AddUser(role, "Secret1"), "Secret1")
-        Return site
-    End Function
-
     <Theory>
     <InlineData(Nothing, "Please select an Excel file.")>
     <InlineData("results.csv", "Only Excel files (.xls, .xlsx) are supported.")>
     <InlineData("results.xlsx", "Worksheet does not have enough rows.")>
     Public Sub Preview_RefusesNoFileAnotherTypeAndTooFewRows(fileName As String, message As String)
-        Dim site = SignedInAs("Admin")
+        Dim site = SiteClient.AsNewUser("Admin")
         Preview(site, fileName, ResultsData.Sheet(False, {"X"}))
         Assert.Contains("title:'" & message & "'", site.Html)
-        Assert.Contains("disabled", site.Html.Substring(site.Html.IndexOf("btnUpload")))
+        Assert.Contains("disabled", Text.RegularExpressions.Regex.Match(site.Html, "<input[^>]*btnUpload[^>]*>").Value)
     End Sub
 
     <Theory>
     <InlineData(False)>
     <InlineData(True)>
     Public Sub Preview_GoodSheet_ShowsTheSummaryAndTheIncompleteStudents(xls As Boolean)
-        Dim site = SignedInAs("Admin")
+        Dim site = SiteClient.AsNewUser("Admin")
         Dim file = ResultsData.Sheet(xls, {"ANAT", "PHYS"},
             New Object() {"P001", "Ama Mensah", "A", 4, 3, 4, "B", 3, 2, 3, 18, 5, 3.6, "First Class"},
             New Object() {"P002", "Kofi Asare", "B", 3, 3, 3, "B", 3, 2, 3, 15, 5, 3.0, "Second Class"},
@@ -50,7 +44,7 @@ Public Class UploadTests
 
     <Fact>
     Public Sub Upload_AsAdmin_WritesStudentsResultsAndTotals_AndASecondUploadUpdatesThem()
-        Dim site = SignedInAs("Admin")
+        Dim site = SiteClient.AsNewUser("Admin")
         Dim course = ResultsData.AddOffering(1, 1)
         Dim index = ResultsData.Unique("U")
         Upload(site, "r.xlsx", ResultsData.Sheet(False, {course}, New Object() {index, "Yaw Darko", "A", 4, 3, 4, 12, 3, 4.0, "First Class"}))
@@ -73,7 +67,7 @@ Public Class UploadTests
 
     <Fact>
     Public Sub Upload_UnmappedAlias_WarnsAndCountsAnError()
-        Dim site = SignedInAs("Admin")
+        Dim site = SiteClient.AsNewUser("Admin")
         Dim course = ResultsData.AddOffering(1, 1)
         Dim index = ResultsData.Unique("U")
         Upload(site, "r.xlsx", ResultsData.Sheet(False, {course, "NOSUCH"}, New Object() {index, "Abla Tetteh", "A", 4, 3, 4, "B", 3, 2, 3, 18, 5, 3.6, "First Class"}))

@@ -77,8 +77,7 @@ Public Class UsersAndRolesTests
         Dim site = SiteClient.AsSuperAdmin()
         site.Get("UsersManagement.aspx")
         Assert.Contains("<td>superadmin</td>", site.Html)
-        Dim admin As New SiteClient()
-        admin.SignIn(Db.AddUser("Admin", "Secret1"), "Secret1")
+        Dim admin = SiteClient.AsNewUser("Admin")
         admin.Get("UsersManagement.aspx")
         Assert.DoesNotContain("<td>superadmin</td>", admin.Html)
         Assert.Contains("Change Password", admin.Html)
@@ -89,8 +88,7 @@ Public Class UsersAndRolesTests
     <InlineData("Admin", "SuperAdmin", "danger'>You are not allowed to create SuperAdmin role.")>
     <InlineData("SuperAdmin", "Registrar", "warning'>Role already exists.")>
     Public Sub AddRole_RefusesWhatTheHandlerRefuses(signedInRole As String, roleName As String, message As String)
-        Dim site As New SiteClient()
-        site.SignIn(Db.AddUser(signedInRole, "Secret1"), "Secret1")
+        Dim site = SiteClient.AsNewUser(signedInRole)
         site.Get("RoleManagement.aspx")
         Dim before = Db.Count("SELECT COUNT(*) FROM roles")
         site.Click("btnAddRole", New With {.txtRoleName = roleName, .txtRoleDesc = "x"})
