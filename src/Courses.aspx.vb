@@ -14,9 +14,9 @@ Public Class Courses
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
         AuthGuard.Protect()
+        AuthorizeAccess()
 
         If Not IsPostBack Then
-            AuthorizeAccess()
             LoadCourses()
         End If
     End Sub
@@ -39,7 +39,7 @@ Public Class Courses
                 INNER JOIN roles r ON u.role_id = r.role_id
                 WHERE u.user_id=@uid", con)
                 cmd.Parameters.AddWithValue("@uid", Session("USER_ID"))
-                Return cmd.ExecuteScalar().ToString()
+                Return Convert.ToString(cmd.ExecuteScalar())
             End Using
         End Using
     End Function

@@ -67,8 +67,9 @@ Public Class RoleManagement
                 cmd.Parameters.AddWithValue("@uid", Session("USER_ID"))
 
                 ' ExecuteScalar returns the first column of the first row, and the user_id
-                ' filter is expected to match a single user.
-                Return cmd.ExecuteScalar().ToString()
+                ' filter is expected to match a single user. With no row it returns Nothing,
+                ' read as an empty role name, which no allowed list holds.
+                Return Convert.ToString(cmd.ExecuteScalar())
 
             End Using
         End Using

@@ -75,11 +75,7 @@ Public Class UsersManagement
 
     ' ---------------- Hash Password ----------------
     Private Function ComputeHash(password As String) As String
-        Using sha256 As SHA256 = SHA256.Create()
-            Dim bytes As Byte() = Encoding.UTF8.GetBytes(password)
-            Dim hash As Byte() = sha256.ComputeHash(bytes)
-            Return Convert.ToBase64String(hash)
-        End Using
+        Return PasswordHasher.HashPassword(password)
     End Function
 
     ' ---------------- GridView Edit / Update / Delete ----------------
@@ -157,6 +153,15 @@ Public Class UsersManagement
             toastrError("Passwords do not match!")
             Return
         End If
+        ' SuperAdmin accounts are hidden from other roles (LoadUsers), so their passwords are too
+        Using con As MySqlConnection = DatabaseHelper.GetConnection()
+            Dim cmd As New MySqlCommand("SELECT r.role_name FROM users u INNER JOIN roles r ON u.role_id = r.role_id WHERE u.user_id=@id", con)
+            cmd.Parameters.AddWithValue("@id", userId)
+            If Session("ROLE") <> "SuperAdmin" AndAlso Convert.ToString(cmd.ExecuteScalar()) = "SuperAdmin" Then
+                toastrError("You cannot change a SuperAdmin password!")
+                Return
+            End If
+        End Using
         Dim hashedPass As String = ComputeHash(newPass)
         Using con As MySqlConnection = DatabaseHelper.GetConnection()
             Dim cmd As New MySqlCommand("UPDATE users SET password_hash=@pass WHERE user_id=@id", con)

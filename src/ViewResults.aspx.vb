@@ -63,10 +63,11 @@ Public Class ViewResults
         End Try
     End Sub
 
-    ' AJAX auto-suggest for student search
-    <WebMethod()>
+    ' AJAX auto-suggest for student search, for signed-in staff only, as the page itself is
+    <WebMethod(EnableSession:=True)>
     <ScriptMethod(ResponseFormat:=ResponseFormat.Json)>
     Public Shared Function GetStudentSuggestions(prefix As String) As List(Of String)
+        If HttpContext.Current.Session("USER_ID") Is Nothing Then Return New List(Of String)()
         Return StudentBLL.SearchStudents(prefix)
     End Function
 End Class

@@ -135,5 +135,5 @@ INSERT INTO semesters (semester_name) VALUES ('First Semester'), ('Second Semest
 INSERT INTO academic_sessions (session_name) VALUES ('2024/2025'), ('2025/2026');
 -- Signs in as superadmin / Admin@123.
 INSERT INTO users (full_name, username, password_hash, role_id)
-    SELECT 'System Administrator', 'superadmin', '6G94qKPK8LYNjnTllCqm2G3BUM08AzOK7yW30tfjrMc=', role_id
+    SELECT 'System Administrator', 'superadmin', '100000:GqABYMHb7G3YQPKRHqsK8Q==:tkAMlFNt7q67ks/aS9Hbw1EXr+GliRkTEWhj+L9sEgw=', role_id
     FROM roles WHERE role_name = 'SuperAdmin';

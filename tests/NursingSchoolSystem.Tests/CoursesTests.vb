@@ -39,6 +39,20 @@ Public Class CoursesTests
         Assert.Equal(before, Db.Count("SELECT COUNT(*) FROM courses"))
     End Sub
 
+    <Fact>
+    Public Sub AddCourse_PostedAfterTheRoleWasWithdrawn_IsSentToUnauthorized()
+        Dim username = Db.AddUser("Registrar", "Secret1")
+        Dim site As New SiteClient()
+        site.SignIn(username, "Secret1")
+        site.Get("Courses.aspx")
+        Db.Scalar("INSERT INTO roles(role_name) VALUES(@p0)", username)
+        Db.Scalar("UPDATE users SET role_id=(SELECT role_id FROM roles WHERE role_name=@p0) WHERE username=@p0", username)
+        Dim code = NewCode()
+        site.Click("btnAddCourse", New With {.txtCourseCode = code, .txtCourseTitle = "Title", .txtCreditHour = "3", .txtWeeks = "16"})
+        Assert.EndsWith("/Unauthorized.aspx", site.Url.AbsolutePath)
+        Assert.Equal(0, Db.Count("SELECT COUNT(*) FROM courses WHERE course_code=@p0", code))
+    End Sub
+
     <Theory>
     <InlineData("Courses.aspx")>
     <InlineData("RoleManagement.aspx")>

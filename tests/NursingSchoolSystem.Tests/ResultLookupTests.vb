@@ -29,7 +29,7 @@ Public Class ResultLookupTests
     End Sub
 
     <Fact>
-    Public Sub ViewResults_SuggestionsAnswerNamesForAPrefix()
+    Public Sub ViewResults_SuggestionsAnswerNamesForAPrefix_ToSignedInStaffOnly()
         Dim site = SiteClient.AsSuperAdmin()
         Dim name = ResultsData.Unique("Suggest ")
         Dim matric = ResultsData.AddStudentResults(name)
@@ -38,6 +38,10 @@ Public Class ResultLookupTests
                       {.Content = New StringContent("{""prefix"":""" & prefix & """}", Text.Encoding.UTF8, "application/json")})
             Assert.Equal("{""d"":[""" & name & """]}", site.Html)
         Next
+        Dim anonymous As New SiteClient()
+        anonymous.Send(New HttpRequestMessage(HttpMethod.Post, New Uri(New Uri(SiteClient.BaseUrl), "ViewResults.aspx/GetStudentSuggestions")) With
+                       {.Content = New StringContent("{""prefix"":""" & name & """}", Text.Encoding.UTF8, "application/json")})
+        Assert.Equal("{""d"":[]}", anonymous.Html)
     End Sub
 
     <Fact>

@@ -30,6 +30,7 @@ Public Class UsersAndRolesTests
         Assert.Contains("<td>" & username & "</td>", site.Html)
         Assert.Equal(1, Db.Count("SELECT COUNT(*) FROM activity_logs WHERE action LIKE @p0", "Added new user 'Ama Owusu' with username '" & username & "'%"))
         Assert.True(CanSignIn(username, "Pass1"))
+        Assert.NotEqual(Db.Hash("Pass1"), Db.Scalar("SELECT password_hash FROM users WHERE username=@p0", username))
     End Sub
 
     <Fact>
@@ -73,7 +74,7 @@ Public Class UsersAndRolesTests
     End Sub
 
     <Fact>
-    Public Sub SuperAdminAccounts_AreListedForASuperAdminOnly()
+    Public Sub SuperAdminAccounts_AreListedAndTheirPasswordsChangedForASuperAdminOnly()
         Dim site = SiteClient.AsSuperAdmin()
         site.Get("UsersManagement.aspx")
         Assert.Contains("<td>superadmin</td>", site.Html)
@@ -81,6 +82,10 @@ Public Class UsersAndRolesTests
         admin.Get("UsersManagement.aspx")
         Assert.DoesNotContain("<td>superadmin</td>", admin.Html)
         Assert.Contains("Change Password", admin.Html)
+        Dim target = Db.AddUser("SuperAdmin", "Secret1")
+        admin.Click("btnSavePassword", New With {.hfPasswordUserId = UserId(target), .txtNewPassword = "NewPass1", .txtConfirmNewPassword = "NewPass1"})
+        Assert.Contains("toastr.error(", admin.Html)
+        Assert.True(CanSignIn(target, "Secret1"))
     End Sub
 
     <Theory>
