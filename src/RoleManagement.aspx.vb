@@ -225,10 +225,10 @@ Public Class RoleManagement
                     cmd.ExecuteNonQuery()
 
                 Catch ex As MySqlException
-                    ' 1062 is MySQL's duplicate-entry error, raised if the database itself
+                    ' MySQL's duplicate-entry error, raised if the database itself
                     ' rejects the name after the count check passed. Any other database error
                     ' is rethrown.
-                    If ex.Number = 1062 Then
+                    If ex.Number = MySqlErrorCode.DuplicateKeyEntry Then
                         litMessage.Text = "<div class='alert alert-warning'>Role already exists.</div>"
                         Exit Sub
                     End If
