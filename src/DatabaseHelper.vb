@@ -10,7 +10,7 @@ Public Class DatabaseHelper
 
     Public Shared Function GetConnection() As MySqlConnection
         Dim conn As New MySqlConnection(connectionString)
-        ' The connection comes back already open. The caller owns it and must dispose it, as both
+        ' The connection comes back already open. The caller owns it and must dispose it, as the
         ' DAL methods do with Using.
         conn.Open()
         Return conn

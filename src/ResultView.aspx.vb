@@ -14,7 +14,7 @@ Public Class ResultView
     ''' dropdown is loaded.
     ''' </summary>
     Protected Sub Page_Load(sender As Object, e As EventArgs) Handles Me.Load
-        Global.NursingSchoolSystem.NursingSchoolSystem.Utilities.AuthGuard.Protect()
+        NursingSchoolSystem.Utilities.AuthGuard.Protect()
         ' Dropdowns are bound only on the first request; on postback their items and the staff
         ' member's selections come back from view state, and rebinding here would reset the
         ' selections before btnSearch_Click reads them.
